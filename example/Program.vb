@@ -30,7 +30,7 @@ Module Program
         AddHandler oPlugin.PropertyGridSettings, AddressOf PropertyGridSettings
 
         Dim oBase As iJ2BasePI = oPlugin
-        Console.WriteLine("{0} | {1} {2} ({3:yyyy-MM-dd}) | {4} | Enabled {5} | SortOrder {6} | Logo {7}x{8}", CType(oPlugin, IIBSPI).Name, oBase.AboutFullName, oBase.AboutVersion, oBase.AboutDate, oBase.UID, oBase.Enabled, oBase.SortOrder, oBase.Logo.Width, oBase.Logo.Height)
+        Console.WriteLine("{0} | {1} {2} ({3:yyyy-MM-dd}) | {4} | Enabled {5} | SortOrder {6} | Logo {7}", CType(oPlugin, IIBSPI).Name, oBase.AboutFullName, oBase.AboutVersion, oBase.AboutDate, oBase.UID, oBase.Enabled, oBase.SortOrder, oBase.Logo.Size)
 
         Dim oTransaction As New IBS_DAL.Transaction2 With {.DAQty = New NORVORA.DecimalAccuracy(2), .DAUnitPrice = New NORVORA.DecimalAccuracy(2), .DALineTotals = New NORVORA.DecimalAccuracy(2)}
         Dim oSource As New BindingSource(oTransaction.TransactionLines, Nothing)
