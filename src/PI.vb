@@ -275,10 +275,10 @@ Public Class PI
     Private Sub DisplayItem(Optional ByVal oItem As IBS_DAL.Item = Nothing)
         Try
             ' With no item given, the current row of the bound transaction grid is shown.
-            If oItem Is Nothing AndAlso Me.oDataBindingSource.Current IsNot Nothing Then
+            If oItem Is Nothing AndAlso Me.oDataBindingSource IsNot Nothing AndAlso Me.oDataBindingSource.Current IsNot Nothing Then
                 oItem = Me.oDataBindingSource.Current
             End If
-            If oItem IsNot Nothing Then
+            If oItem IsNot Nothing AndAlso Me.oTransaction IsNot Nothing Then
                 DisplayLine(oItem.Description, 1, HorizontalAlignment.Left)
                 ' Quantity, unit price and line total are each rounded with the transaction's own
                 ' decimal accuracy. The "~" separators mark where the justified gaps go.

@@ -161,8 +161,10 @@ Public Class PluginTests
     <Fact>
     Public Sub StoredName_UnknownIsReportedAndOpensNothing_OtherCaseMatches()
         Start("NoSuchDisplay")
+        Plugin.DisplayPOSEvent(enumCDMessageType.Item, New IBS_DAL.Item With {.Description = "Coffee"})
+        Plugin.DisplayPOSEvent(enumCDMessageType.Item, Nothing)
         Assert.Equal("", Out.ToString)
-        Assert.Contains("ERROR: Invalid Customer Display Service Object Name: 'NoSuchDisplay'.", Err.ToString)
+        Assert.Equal("ERROR: Invalid Customer Display Service Object Name: 'NoSuchDisplay'." & Environment.NewLine, Err.ToString)
 
         Plugin = Host()
         Start("simulateddisplay1X16")
