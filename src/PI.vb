@@ -103,10 +103,16 @@ Public Class PI
 
             End If
         Catch ex As Exception
-
+            Dim oErr As Exception = ex
+            LogError(oErr)
+            ErrorMsg(String.Format("Application {0} captured an exception while", IBS.Main.oApp.AppName) & Environment.NewLine & "opening the Customer Display!")
+            If DebugMode() OrElse IBS.Main.oApp.UserInfo.IsDealer Then
+                ErrorMsg(oErr.Message)
+                If DebugMode() Then Debugger.Break()
+            End If
         End Try
 
-        ' Exceptions above are dropped without logging, so this call always runs. It does nothing
+        ' Exceptions above are logged and reported, then this call still runs. It does nothing
         ' while oCD is Nothing.
         DisplayCopyright()
     End Sub

@@ -207,6 +207,9 @@ Public Class PluginTests
     Public Sub Settings_FailWithNoHandler_NoValueReturned_OrASaveTheHostRefuses()
         Assert.Equal("Event 'SettingsAction' is not handled!", Assert.Throws(Of Exception)(Function() New PI().Enabled).Message)
         Assert.Equal("Could not get Settigns for this Plugin!", Assert.Throws(Of Exception)(Function() Plugin.Enabled).Message)
+        Plugin.InitCD(Tran, Source)
+        Assert.Contains("LOG: System.Exception: Could not get Settigns for this Plugin!", Err.ToString)
+        Assert.Contains("opening the Customer Display!", Err.ToString)
 
         Dim refuse As New PI
         AddHandler refuse.SettingsAction, Sub(sender, e) e.SettingValue = If(e.SettingAction = J2BasePI.PluginSettingsEventArgs.enumSettingAction.Get, New clsPluginSettings().SerializeToXML, Nothing)
