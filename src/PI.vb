@@ -103,11 +103,10 @@ Public Class PI
 
             End If
         Catch ex As Exception
-            Dim oErr As Exception = ex
-            LogError(oErr)
+            LogError(ex)
             ErrorMsg(String.Format("Application {0} captured an exception while", IBS.Main.oApp.AppName) & Environment.NewLine & "opening the Customer Display!")
             If DebugMode() OrElse IBS.Main.oApp.UserInfo.IsDealer Then
-                ErrorMsg(oErr.Message)
+                ErrorMsg(ex.Message)
                 If DebugMode() Then Debugger.Break()
             End If
         End Try
@@ -159,11 +158,10 @@ Public Class PI
         Catch ex As Exception
             ' Other exceptions are logged and shown with a generic message. The exception text is
             ' only shown in debug mode or to dealer users.
-            Dim oErr As Exception = ex
-            LogError(oErr)
+            LogError(ex)
             ErrorMsg(String.Format("Application {0} captured an exception while", IBS.Main.oApp.AppName) & Environment.NewLine & "Displaying a POS Message on the Customer Display!")
             If DebugMode() OrElse IBS.Main.oApp.UserInfo.IsDealer Then
-                ErrorMsg(oErr.Message)
+                ErrorMsg(ex.Message)
                 If DebugMode() Then Debugger.Break()
             End If
         End Try
@@ -180,11 +178,10 @@ Public Class PI
         Catch ex As myAppException
             ErrorMsg(ex.Message)
         Catch ex As Exception
-            Dim oErr As Exception = ex
-            LogError(oErr)
+            LogError(ex)
             ErrorMsg(String.Format("Application {0} captured an exception while", IBS.Main.oApp.AppName) & Environment.NewLine & "clearing all lines in customer display!")
             If DebugMode() OrElse IBS.Main.oApp.UserInfo.IsDealer Then
-                ErrorMsg(oErr.Message)
+                ErrorMsg(ex.Message)
                 If DebugMode() Then Debugger.Break()
             End If
         End Try
@@ -214,11 +211,10 @@ Public Class PI
         Catch ex As myAppException
             ErrorMsg(ex.Message)
         Catch ex As Exception
-            Dim oErr As Exception = ex
-            LogError(oErr)
+            LogError(ex)
             ErrorMsg(String.Format("Application {0} captured an exception while", IBS.Main.oApp.AppName) & Environment.NewLine & "Displaying a line in the Customer Display!")
             If DebugMode() OrElse IBS.Main.oApp.UserInfo.IsDealer Then
-                ErrorMsg(oErr.Message)
+                ErrorMsg(ex.Message)
                 If DebugMode() Then Debugger.Break()
             End If
         End Try
@@ -268,11 +264,10 @@ Public Class PI
         Catch ex As myAppException
             ErrorMsg(ex.Message)
         Catch ex As Exception
-            Dim oErr As Exception = ex
-            LogError(oErr)
+            LogError(ex)
             ErrorMsg(String.Format("Application {0} captured an exception while", IBS.Main.oApp.AppName) & Environment.NewLine & "Displaying a line in the Customer Display!")
             If DebugMode() OrElse IBS.Main.oApp.UserInfo.IsDealer Then
-                ErrorMsg(oErr.Message)
+                ErrorMsg(ex.Message)
                 If DebugMode() Then Debugger.Break()
             End If
         End Try
@@ -293,11 +288,10 @@ Public Class PI
         Catch ex As myAppException
             ErrorMsg(ex.Message)
         Catch ex As Exception
-            Dim oErr As Exception = ex
-            LogError(oErr)
+            LogError(ex)
             ErrorMsg(String.Format("Application {0} captured an exception while", IBS.Main.oApp.AppName) & Environment.NewLine & "displaying the Current Item in the Customer display.")
             If DebugMode() OrElse IBS.Main.oApp.UserInfo.IsDealer Then
-                ErrorMsg(oErr.Message)
+                ErrorMsg(ex.Message)
                 If DebugMode() Then Debugger.Break()
             End If
         End Try
@@ -311,11 +305,10 @@ Public Class PI
         Catch ex As myAppException
             ErrorMsg(ex.Message)
         Catch ex As Exception
-            Dim oErr As Exception = ex
-            LogError(oErr)
+            LogError(ex)
             ErrorMsg(String.Format("Application {0} captured an exception while", IBS.Main.oApp.AppName) & Environment.NewLine & "displaying the weight in the Customer Display.")
             If DebugMode() OrElse IBS.Main.oApp.UserInfo.IsDealer Then
-                ErrorMsg(oErr.Message)
+                ErrorMsg(ex.Message)
                 If DebugMode() Then Debugger.Break()
             End If
         End Try
