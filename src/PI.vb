@@ -488,8 +488,7 @@ Public Class PI
     'iJ2BasePI
     Public ReadOnly Property DLLFile As String Implements iJ2BasePI.DLLFile
         Get
-            Dim oFileInfo As New System.IO.FileInfo(Reflection.Assembly.GetExecutingAssembly.Location)
-            Return oFileInfo.FullName
+            Return New System.IO.FileInfo(Reflection.Assembly.GetExecutingAssembly.Location).FullName
         End Get
     End Property
 
