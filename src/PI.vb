@@ -383,19 +383,18 @@ Public Class PI
     End Sub
 
     Public Sub EditSettings() Implements iJ2BaseSettingsPI.EditSettings
-        ' This local variable hides the oSettings property within this method.
-        Dim oSettings As clsPluginSettings
+        Dim oEditedSettings As clsPluginSettings
 
         Dim eSettings As New PluginSettingsEventArgs With {.SettingAction = PluginSettingsEventArgs.enumSettingAction.Get, .Plugin = Me, .SettingName = App_Library.SettingNames.General}
         RaiseSettingAction(eSettings)
         If eSettings.SettingValue IsNot Nothing Then
-            oSettings = clsPluginSettings.DeserializeFromXML(eSettings.SettingValue)
+            oEditedSettings = clsPluginSettings.DeserializeFromXML(eSettings.SettingValue)
 
             ' Cancel starts as True, so the grid handler must clear it for the edits to be saved.
             Dim e As New CancelEventArgs With {.Cancel = True}
-            RaiseEvent PropertyGridSettings(oSettings, e)
+            RaiseEvent PropertyGridSettings(oEditedSettings, e)
             If Not e.Cancel Then
-                eSettings.SettingValue = oSettings.SerializeToXML
+                eSettings.SettingValue = oEditedSettings.SerializeToXML
                 eSettings.SettingAction = PluginSettingsEventArgs.enumSettingAction.Set
                 RaiseSettingAction(eSettings)
                 ' Drops the cached copy so the next oSettings read reloads what was just saved.
