@@ -223,27 +223,27 @@ Public Class PI
     Private Sub DisplayLineJustified(ByVal Text As String, ByVal Row As Integer)
         Try
             If oCD IsNot Nothing AndAlso oCD.Rows >= Row AndAlso oCD.DeviceEnabled Then
-                Dim lstEC = Text.Split("~"c).Select(Function(f) f.Trim)
-                Dim lenTotal = lstEC.Sum(Function(f) f.Length)
+                Dim lstParts = Text.Split("~"c).Select(Function(f) f.Trim)
+                Dim lenTotal = lstParts.Sum(Function(f) f.Length)
 
                 ' When the parts already fill or exceed the width, there is no space to share, so
                 ' the parts run together and the Left call below cuts them at the column limit.
                 Dim lenSpace As Integer = Math.Max(oCD.Columns - lenTotal, 0)
                 Dim spaceBetween As Integer = 0
 
-                If lstEC.Count > 1 Then
+                If lstParts.Count > 1 Then
                     ' Example with 20 columns and "2~@~1.50~=~3.00": the parts are 1+1+4+1+4 = 11
                     ' characters, leaving 9 spaces for 4 gaps, so each gap gets 2 spaces and 1 is
                     ' left over.
-                    spaceBetween = Math.Floor(lenSpace / (lstEC.Count - 1))
+                    spaceBetween = Math.Floor(lenSpace / (lstParts.Count - 1))
                 End If
                 ' Leftover spaces go one each to the leftmost gaps. In the example, the first gap
                 ' gets 3 spaces, giving "2   @  1.50  =  3.00", exactly 20 wide.
-                Dim extraSpaces As Integer = lenSpace - spaceBetween * (lstEC.Count - 1)
+                Dim extraSpaces As Integer = lenSpace - spaceBetween * (lstParts.Count - 1)
 
                 Text = ""
 
-                For Each s In lstEC
+                For Each s In lstParts
                     Dim addExtra As Boolean = False
 
                     ' No gap is placed before the first part, so only the gaps between parts use
